@@ -48,8 +48,8 @@ Public Class frmScan
 
         AddHandler modMireza.EvnFirmwarePercent, AddressOf ShowPiercent
 
-        If System.IO.File.Exists(pfad & "\logo.png") = True Then
-            picLogo.Image = New System.Drawing.Bitmap(pfad & "\logo.png")
+        If System.IO.File.Exists(pfad & "/logo.png") = True Then
+            picLogo.Image = New System.Drawing.Bitmap(pfad & "/logo.png")
             If picLogo.Height <= picLogo.Height Then
                 picLogo.Top = (pnlTitle.Height - picLogo.Height) / 2
             Else
@@ -629,7 +629,7 @@ Public Class frmScan
         dataBuff = System.Text.ASCIIEncoding.Default.GetBytes(dataStr)
 
         Try
-            UDP.Connect(System.Net.IPAddress.Parse("239.255.255.250"), 1900)
+            UDP.Connect(System.Net.IPAddress.Parse(My.Settings.ssdpAddr), 1900)
             UDP.Send(dataBuff, dataBuff.Length)
             UDP.Close()
             UDP = Nothing
@@ -683,8 +683,8 @@ Public Class frmScan
                     If (index1 > 0) And ((index2 - index1) > 7) Then
                         text1 = Mid(data1, index1 + 7, index2 - index1 - 7)
                         index1 = InStr(data1, "RE.mireZa.pl: ")
-                        If data1.Length >= (index1 + 12 + 32) Then
-                            text2 = data1.Substring(index1 + 12, 32)
+                        If data1.Length >= (index1 + 13 + 32) Then
+                            text2 = data1.Substring(index1 + 13, 32)
                             If text2 = RndStr Then
                                 collPort.Add(text1)
                                 collIpAddr.Add(ep.Address.ToString, text1)
@@ -705,6 +705,7 @@ Public Class frmScan
 
     Private Sub timSsdp_Tick(sender As Object, e As EventArgs) Handles timSsdp.Tick
         timSsdp.Enabled = False
+        UDP_In.Close()
     End Sub
 
     Private Sub picFlagPl_Click(sender As Object, e As EventArgs) Handles picFlagPl.Click
