@@ -307,8 +307,8 @@ Public Class frmChart
 
 		' The scale image supplies axes and labels; if the file is missing, img stays Nothing and
 		' Graphics.FromImage throws.
-		If IO.File.Exists(installationDir & "\scale_m.png") Then
-			img = Image.FromFile(installationDir & "\scale_m.png", True)
+		If IO.File.Exists(installationDir & "/scale_m.png") Then
+			img = Image.FromFile(installationDir & "/scale_m.png", True)
 		End If
 
 		Dim g As Graphics = Graphics.FromImage(img)
@@ -387,8 +387,8 @@ Public Class frmChart
 		Dim penTemp As Pen = New Pen(Color.FromArgb(&HFA, &H62, &H0), 1)
 
 		' Same missing-file rule as for scale_m.png.
-		If IO.File.Exists(installationDir & "\scale_h.png") Then
-			img = Image.FromFile(installationDir & "\scale_h.png", True)
+		If IO.File.Exists(installationDir & "/scale_h.png") Then
+			img = Image.FromFile(installationDir & "/scale_h.png", True)
 		End If
 
 		Dim g As Graphics = Graphics.FromImage(img)
@@ -649,6 +649,9 @@ Public Class frmChart
 			Case Keys.Left
 				If infoTime > 0 Then infoTime -= 1
 				ShowInfo()
+				Return True
+			Case Keys.Control Or Keys.P
+				PrintChart.Print()
 				Return True
 		End Select
 		Return MyBase.ProcessCmdKey(msg, keyData)
