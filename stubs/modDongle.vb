@@ -183,7 +183,7 @@ Public Module modDongle
     End Sub
 
     Private Function NewKind(ByVal s As Sensor) As Boolean
-        Return Array.IndexOf(New Integer() {&HB2, &HA2, &HB6, &HB3}, s.Manuf >> 8) >= 0
+        Return Array.IndexOf(New Integer() {&HB2, &HA2, &HB6, &HB3}, CInt(s.Manuf >> 8)) >= 0
     End Function
 
     Private Function Aes(ByVal data() As Byte, ByVal key As String) As Byte()
