@@ -4,12 +4,14 @@
 # (interfaces.txt "COM7", and CSR 0 through the registry). DISPLAY=:n uses that display instead.
 set -e
 cd "$(dirname "$0")"
+command -v mono >/dev/null && command -v xvfb-run >/dev/null && command -v socat >/dev/null && command -v gcc >/dev/null ||
+    { apt-get update -qq && apt-get install -y -qq mono-complete xvfb xauth socat gcc >/dev/null; }
 dotnet build -v q -nologo stubs/DongleStub.vbproj
 dotnet build -v q -nologo src/drareTia.vbproj
 app=src/bin/Debug/net48
 gcc -shared -fPIC -o stubs/bin/ptyshim.so stubs/ptyshim.c -ldl
 mono stubs/bin/Debug/net48/DongleStub.exe stubs/sensors.txt COM7 &
-trap 'kill $(jobs -p) 2>/dev/null' EXIT
+trap 'kill $(jobs -p) 2>/dev/null; pkill -f "link=COM7,wait-slave"' EXIT
 printf 'LAN 127.0.0.1,127.0.0.1\nCOM7\n' > $app/interfaces.txt
 sed -i 's/<value>239.255.255.250</<value>127.0.0.1</' $app/drareTia.exe.config
 cd $app

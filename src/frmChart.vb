@@ -651,6 +651,7 @@ Public Class frmChart
 				ShowInfo()
 				Return True
 			Case Keys.Control Or Keys.P
+				PrintChart.DefaultPageSettings.Landscape = True
 				PrintChart.Print()
 				Return True
 		End Select
