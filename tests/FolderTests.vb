@@ -35,34 +35,29 @@ Public Class FolderTests
             Finally
                 chart.Close()
             End Try
-             End Sub)
+        End Sub)
     End Sub
 
     <Fact>
     Public Sub Folders_RenameRefusesAnEmptyNameAndDeleteRemovesFolderAndItem()
-        OnUi(Sub()
-            For Each name As String In {"Shed", "Barn"}
-                If Directory.Exists(DataDir(name)) Then Directory.Delete(DataDir(name), True)
-            Next
-            WriteDay("Shed", "2026_12_01", "2026-12-01 10:00:00;1;20;40")
-            Dim form As frmScan = LoadScan("en-US", "")
-            Try
-                Dim item As ListViewItem = Pick(form, "Shed")
-                Dim edit As New LabelEditEventArgs(item.Index, "")
-                CallPrivate(form, "lsvDevices_AfterLabelEdit", form.lsvDevices, edit)
-                Assert.True(edit.CancelEdit)
-                Assert.True(Directory.Exists(DataDir("Shed")))
-                CallPrivate(form, "lsvDevices_AfterLabelEdit", form.lsvDevices, New LabelEditEventArgs(item.Index, "Barn"))
-                Assert.False(Directory.Exists(DataDir("Shed")))
-                Assert.True(File.Exists(Path.Combine(DataDir("Barn"), "Shed_2026_12_01.csv")))
-                item.Text = "Barn"
-                Messages(Sub() CallPrivate(form, "mnuDelete_Click", Nothing, EventArgs.Empty), DialogResult.Yes)
-                Assert.False(Directory.Exists(DataDir("Barn")))
-                Assert.DoesNotContain("Barn|folder", Items(form))
-            Finally
-                CloseScan(form)
-            End Try
-             End Sub)
+        For Each name As String In {"Shed", "Barn"}
+            If Directory.Exists(DataDir(name)) Then Directory.Delete(DataDir(name), True)
+        Next
+        WriteDay("Shed", "2026_12_01", "2026-12-01 10:00:00;1;20;40")
+        WithScan(Sub(form)
+            Dim item As ListViewItem = Pick(form, "Shed")
+            Dim edit As New LabelEditEventArgs(item.Index, "")
+            CallPrivate(form, "lsvDevices_AfterLabelEdit", form.lsvDevices, edit)
+            Assert.True(edit.CancelEdit)
+            Assert.True(Directory.Exists(DataDir("Shed")))
+            CallPrivate(form, "lsvDevices_AfterLabelEdit", form.lsvDevices, New LabelEditEventArgs(item.Index, "Barn"))
+            Assert.False(Directory.Exists(DataDir("Shed")))
+            Assert.True(File.Exists(Path.Combine(DataDir("Barn"), "Shed_2026_12_01.csv")))
+            item.Text = "Barn"
+            Messages(Sub() CallPrivate(form, "mnuDelete_Click", Nothing, EventArgs.Empty), DialogResult.Yes)
+            Assert.False(Directory.Exists(DataDir("Barn")))
+            Assert.DoesNotContain("Barn|folder", Items(form))
+        End Sub, "en-US", "")
     End Sub
 
     <Fact>

@@ -1,36 +1,26 @@
 Public Class ScanTests
     <Fact>
     Public Sub Scan_ListsEachSensorOncePerScanSortedWithIconAndTooltip()
-        OnUi(Sub()
-            Dim form As frmScan = LoadScan("en-US", "LAN test", "LAN test,127.0.0.1")
-            Try
-                form.txtAdvPswd.Text = "garden1"
-                Dim sensors() As String = {"Kitchen|dev_93", "Cellar|dev_b2", "<Boiler>|dev_96", "Freezer|deve_92", "Garden|dev_9b", "Power meter|dev_82"}
-                Scan(form)
-                Assert.Equal(sensors, Items(form).Take(6))
-                Scan(form)
-                Assert.Equal(sensors, Items(form).Take(6))
-                Assert.DoesNotContain(Items(form).Skip(6), Function(i) Not i.EndsWith("|folder"))
-                Assert.Equal("D4:C0:FF:EE:00:93" & vbNewLine & "-----------------------------" & vbNewLine & "Tx Power: 4 dBm" & vbNewLine & "Rx Rssi: -58 dBm" &
-                             vbNewLine & "Temp: 21.50°C" & vbNewLine & "Humidity: 45.20%" & vbNewLine & "XYZ: [1,1,1]" & vbNewLine & "Batt: 2.88V", Pick(form, "Kitchen").ToolTipText)
-            Finally
-                CloseScan(form)
-            End Try
-             End Sub)
+        WithScan(Sub(form)
+            form.txtAdvPswd.Text = "garden1"
+            Dim sensors() As String = {"Kitchen|dev_93", "Cellar|dev_b2", "<Boiler>|dev_96", "Freezer|deve_92", "Garden|dev_9b", "Power meter|dev_82"}
+            Scan(form)
+            Assert.Equal(sensors, Items(form).Take(6))
+            Scan(form)
+            Assert.Equal(sensors, Items(form).Take(6))
+            Assert.DoesNotContain(Items(form).Skip(6), Function(i) Not i.EndsWith("|folder"))
+            Assert.Equal("D4:C0:FF:EE:00:93" & vbNewLine & "-----------------------------" & vbNewLine & "Tx Power: 4 dBm" & vbNewLine & "Rx Rssi: -58 dBm" &
+                         vbNewLine & "Temp: 21.50°C" & vbNewLine & "Humidity: 45.20%" & vbNewLine & "XYZ: [1,1,1]" & vbNewLine & "Batt: 2.88V", Pick(form, "Kitchen").ToolTipText)
+        End Sub, "en-US", "LAN test", "LAN test,127.0.0.1")
     End Sub
 
     <Fact>
     Public Sub Scan_PortWithoutDongleShowsMessageAndStaysUsable()
-        OnUi(Sub()
-            Dim form As frmScan = LoadScan("en-US", "COM_NONE", "COM_NONE")
-            Try
-                Assert.Equal({"No dongle found on this port!"}, Messages(Sub() CallPrivate(form, "picScan_Click", Nothing, EventArgs.Empty)))
-                Assert.True(form.picScan.Enabled)
-                Assert.False(form.picWait.Visible)
-            Finally
-                CloseScan(form)
-            End Try
-             End Sub)
+        WithScan(Sub(form)
+            Assert.Equal({"No dongle found on this port!"}, Messages(Sub() CallPrivate(form, "picScan_Click", Nothing, EventArgs.Empty)))
+            Assert.True(form.picScan.Enabled)
+            Assert.False(form.picWait.Visible)
+        End Sub, "en-US", "COM_NONE", "COM_NONE")
     End Sub
 
     ' Advertised bytes as the tooltip reads them: readings in hundredths, battery in the top nibble.
@@ -53,6 +43,6 @@ Public Class ScanTests
             For Each line As String In lines.Split("|"c)
                 Assert.Contains(vbNewLine & line, tip)
             Next
-             End Sub)
+        End Sub)
     End Sub
 End Class

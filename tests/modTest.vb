@@ -57,6 +57,18 @@ Module modTest
         Return form
     End Function
 
+    ' Runs the test on frmScan loaded as the program loads it, and closes the form after it.
+    Public Sub WithScan(ByVal test As Action(Of frmScan), ByVal culture As String, ByVal port As String, ParamArray interfaces() As String)
+        OnUi(Sub()
+                 Dim form As frmScan = LoadScan(culture, port, interfaces)
+                 Try
+                     test(form)
+                 Finally
+                     CloseScan(form)
+                 End Try
+             End Sub)
+    End Sub
+
     ' The SSDP receiver lets go of its port when timSsdp ends the discovery. The program has one
     ' frmScan for its life; a closed one of a test lets go of the driver's events too.
     Public Sub CloseScan(ByVal form As frmScan)
