@@ -76,10 +76,14 @@ Module modMain
         Dim days As New SortedDictionary(Of String, Text.StringBuilder)
         For Each rec As mireZaRecord In ReadRecords()
             Dim dayFile As String = Path.Combine(folder, CurrDevice.Name & rec.Time.ToString("_yyyy_MM_dd") & ".csv")
-            If Not days.ContainsKey(dayFile) Then days(dayFile) = New Text.StringBuilder
-            days(dayFile).Append(rec.Time.ToString("yyyy-MM-dd HH:mm:ss") & ";1;" & rec.Temp.ToString & ";" & rec.Hum.ToString)
-            If rec.Press <> 0 Then days(dayFile).Append(";" & rec.Press.ToString)
-            days(dayFile).AppendLine()
+            Dim rows As Text.StringBuilder = Nothing
+            If Not days.TryGetValue(dayFile, rows) Then
+                rows = New Text.StringBuilder
+                days(dayFile) = rows
+            End If
+            rows.Append(rec.Time.ToString("yyyy-MM-dd HH:mm:ss") & ";1;" & rec.Temp.ToString & ";" & rec.Hum.ToString)
+            If rec.Press <> 0 Then rows.Append(";" & rec.Press.ToString)
+            rows.AppendLine()
         Next
         If days.Count > 0 Then Directory.CreateDirectory(folder)
         For Each day In days
