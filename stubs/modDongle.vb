@@ -68,8 +68,11 @@ Public Module modDongle
     End Sub
 
     ' Makes the port known as a USB dongle's, where USBPortEnumerator looks for it.
+    ' Flushed at once, since Mono writes its registry to disk only a few seconds after a change.
     Public Sub RegisterPort(ByVal port As String)
-        Microsoft.Win32.Registry.LocalMachine.CreateSubKey("SYSTEM\CurrentControlSet\Enum\FTDIBUS\VID_0403+PID_6015+STUB\0000\Device Parameters").SetValue("PortName", port)
+        Dim key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("SYSTEM\CurrentControlSet\Enum\FTDIBUS\VID_0403+PID_6015+STUB\0000\Device Parameters")
+        key.SetValue("PortName", port)
+        key.Flush()
     End Sub
 
     ' rec;addr;first minute;last minute;temperature from;to;humidity from;to[;pressure from;to]:
