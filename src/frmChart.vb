@@ -34,7 +34,7 @@ Public Class frmChart
 	Private ChartWidth As UInteger
 
 	Private Sub frmChart_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
-		If Asc(e.KeyChar) = Keys.Left Then infoTime += 1
+		If Asc(e.KeyChar) = Keys.Left And infoTime < 1439 Then infoTime += 1
 		ShowInfo()
 	End Sub
 
@@ -286,6 +286,7 @@ Public Class frmChart
 			End If
 		Next
 
+		g.Dispose()
 		pic.SizeMode = PictureBoxSizeMode.AutoSize
 		pic.Image = bmp
 	End Sub
@@ -367,6 +368,7 @@ Public Class frmChart
 		rectText.X = 686
 		g.DrawString(lblDate.Text, fontScale, brushScale, rectText, textFormat)
 		ShowPressure(g, img.Height, 624, 380)
+		g.Dispose()
 		pic.SizeMode = PictureBoxSizeMode.AutoSize
 		pic.Image = img
 	End Sub
@@ -443,6 +445,7 @@ Public Class frmChart
 		rectText.X = 1406
 		g.DrawString(lblDate.Text, fontScale, brushScale, rectText, textFormat)
 		ShowPressure(g, img.Height, 1340, 380)
+		g.Dispose()
 		pic.SizeMode = PictureBoxSizeMode.AutoSize
 		pic.Image = img
 	End Sub
@@ -524,6 +527,7 @@ Public Class frmChart
 	End Sub
 
 	Private Sub paintChart()
+		Dim oldImage As Image = picChart1.Image
 		Select Case mode
 			Case 1
 				paintChart1(picChart1)
@@ -532,6 +536,7 @@ Public Class frmChart
 			Case 3
 				paintChart3(picChart1)
 		End Select
+		If oldImage IsNot Nothing Then oldImage.Dispose()
 		' Hidden after each repaint, since its position and values belong to the previously shown
 		' day.
 		pnlInfo.Visible = False
