@@ -20,6 +20,7 @@ Public Class frmScan
     Dim DeviceMenu As Boolean
 
     Private Sub frmScan_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
+        UDP_In.Close()
         If dongleFind Then
             Deinit()
         End If
@@ -50,7 +51,7 @@ Public Class frmScan
 
         If System.IO.File.Exists(pfad & "/logo.png") = True Then
             picLogo.Image = New System.Drawing.Bitmap(pfad & "/logo.png")
-            If picLogo.Height <= picLogo.Height Then
+            If picLogo.Height <= pnlTitle.Height Then
                 picLogo.Top = (pnlTitle.Height - picLogo.Height) / 2
             Else
                 picLogo.Height = picLogo.Height
@@ -134,7 +135,7 @@ Public Class frmScan
                 stream = File.OpenText(pfad & "/interfaces.txt")
                 While (Not stream.EndOfStream)
                     port = stream.ReadLine()
-                    If port.Substring(0, 3) = "COM" Then
+                    If port.StartsWith("COM") Then
                         collPort.Add(port)
                     ElseIf InStr(port, ",") > 0 Then
                         data = port.Split(","c)
@@ -405,10 +406,10 @@ Public Class frmScan
                 wsp = (BitConverter.ToUInt32(device.Data, 2)) / (BitConverter.ToUInt16(device.Data, 6) And &H3FF)
                 data += vbNewLine & "∑: " & wsp.ToString("0.00") & unit1
             Else
-                data += vbNewLine & "P: - -" & unit1
+                data += vbNewLine & "P: - -" & unit2
                 data += vbNewLine & "∑: - -" & unit1
             End If
-            If device.Data.Length > 9 Then
+            If device.Data.Length > 10 Then
                 battval = device.Data(8) >> 4
                 data += vbNewLine & "Batt: " & (1.8 + (battval - 2) * 0.12).ToString("0.00") & "V"
 
@@ -679,20 +680,22 @@ Public Class frmScan
                 If InStr(data1, "mireZa-LAN") > 0 Then
                     Debug.Print(ep.Address.ToString)
                     index1 = InStr(data1, "MYNAME:")
-                    index2 = InStr(index1, data1, vbCrLf)
+                    index2 = InStr(index1 + 1, data1, vbCrLf)
                     If (index1 > 0) And ((index2 - index1) > 7) Then
                         text1 = Mid(data1, index1 + 7, index2 - index1 - 7)
                         index1 = InStr(data1, "RE.mireZa.pl: ")
                         If data1.Length >= (index1 + 13 + 32) Then
                             text2 = data1.Substring(index1 + 13, 32)
                             If text2 = RndStr Then
-                                collPort.Add(text1)
-                                collIpAddr.Add(ep.Address.ToString, text1)
-                                If text1 = My.Settings.port Then
-                                    collPortIndex = collPort.Count
-                                    collPortOld = collPortIndex
-                                    lblPort.Text = collPort(collPortIndex)
-                                End If
+                                Me.Invoke(Sub()
+                                              collPort.Add(text1)
+                                              collIpAddr.Add(ep.Address.ToString, text1)
+                                              If text1 = My.Settings.port Then
+                                                  collPortIndex = collPort.Count
+                                                  collPortOld = collPortIndex
+                                                  lblPort.Text = collPort(collPortIndex)
+                                              End If
+                                          End Sub)
                             End If
                         End If
                     End If

@@ -32,7 +32,8 @@ Public Class ScanTests
     <InlineData(&H9601, "0000000000005014", "Temp: 52.00°C|Out: 1")>
     <InlineData(&H9400, "0020000001800100", "Temp: 0.01°C|XYZ: [?,?,?]")>
     <InlineData(&H8240, "320040E20100E843B76400", "P: 3.00 m³/min.|∑: 123.46 m³|Batt: 2.88V|Foto: 47%|Daily: 100 m³")>
-    <InlineData(&H8200, "0000000000000000", "P: - - kWh|∑: - - kWh")>
+    <InlineData(&H8200, "320040E20100E803B764", "P: 3.00 kW|∑: 123.46 kWh")>
+    <InlineData(&H8200, "0000000000000000", "P: - - kW|∑: - - kWh")>
     <InlineData(&H8900, "00FFFC0008000400640000FF9C", "Ax:-1|Ay:2|Az:1|Mx:100|My:0|Mz:-100")>
     Public Sub Tooltip_DecodesEachSensorType(ByVal manuf As Integer, ByVal data As String, ByVal lines As String)
         OnUi(Sub()

@@ -20,7 +20,19 @@ Public Class StartTests
             Assert.Equal("mireZa-LAN 01", ports(0))
             Assert.Equal("CSR 0", ports(1))
             Assert.Equal({"LAN test", "COM9"}, ports.Skip(ports.Count - 2))
-        End Sub, "en-US", "COM9", "LAN test,127.0.0.1", "COM9")
+        End Sub, "en-US", "COM9", "LAN test,127.0.0.1", "", "COM9")
+    End Sub
+
+    <Fact>
+    Public Sub Close_DuringTheSsdpSearchEndsItsReceiver()
+        WithScan(Sub(form)
+            Dim field = Function(name As String) form.GetType().GetField(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(form)
+            Dim receiver As Threading.Thread = field("ThreadReceiveUdp")
+            PumpWhile(Function() Not CType(field("collPort"), Collection).Cast(Of String).Contains("mireZa-LAN 01"))
+            form.Close()
+            PumpWhile(Function() receiver.IsAlive, 2)
+            Assert.False(receiver.IsAlive)
+        End Sub, "en-US", "")
     End Sub
 
     <Fact>
