@@ -47,7 +47,7 @@ Public Class frmScan
         txtAdvPswd.MaxLength = 16
         lsvDevices.ShowItemToolTips = True
 
-        AddHandler modMireza.EvnFirmwarePercent, AddressOf ShowPiercent
+        AddHandler modMireza.EvnFirmwarePercent, AddressOf ShowPercent
 
         If System.IO.File.Exists(pfad & "/logo.png") = True Then
             picLogo.Image = New System.Drawing.Bitmap(pfad & "/logo.png")
@@ -220,7 +220,7 @@ Public Class frmScan
 
     Private Sub NewDevice(ByVal device As mireZa)
         Dim image As String
-        Dim data As ListViewItem = Nothing
+        Dim item As ListViewItem = Nothing
 
         Debug.Print("N:" & device.Addr)
         Dim manuf As UInt16 = device.Manuf
@@ -241,30 +241,30 @@ Public Class frmScan
                 If device.Name <> "" Then
                     Debug.Print(device.Name & "   " & device.Manuf.ToString("X4"))
                     If device.NonConn And (device.DirConn = False) Then
-                        data = lsvDevices.Items.Add("<" & device.Name & ">", image)
+                        item = lsvDevices.Items.Add("<" & device.Name & ">", image)
                     Else
-                        data = lsvDevices.Items.Add(device.Name, image)
+                        item = lsvDevices.Items.Add(device.Name, image)
                     End If
 
-                    data.Tag = device.Addr & device.Rssi.ToString
-                    data.ToolTipText = MakeToolTip(device)
+                    item.Tag = device.Addr & device.Rssi.ToString
+                    item.ToolTipText = MakeToolTip(device)
                     devicesCount += 1
                 End If
             End If
         End If
     End Sub
 
-    Private k As Integer
+    Private scanStep As Integer
     Private Sub timScan_Tick(sender As System.Object, e As System.EventArgs) Handles timScan.Tick
-        If k < 10 Then
-            lblWait.Text = k * 10 & "%"
-            If k = 0 Then
+        If scanStep < 10 Then
+            lblWait.Text = scanStep * 10 & "%"
+            If scanStep = 0 Then
                 AdvStop()
                 ScanStart()
             End If
-            k += 1
+            scanStep += 1
         Else
-            k = 0
+            scanStep = 0
             ScanStop()
             timScan.Enabled = False
             ShowAction(False)
@@ -418,9 +418,9 @@ Public Class frmScan
                 data += vbNewLine & "Daily: " & ((BitConverter.ToUInt16(device.Data, 9)) And &H3FFF).ToString & unit1
             End If
         ElseIf manuf = &H8900 Then
-            data += vbNewLine & "Ax:" & GetReverseInt16(device.Data, 1) / 4.ToString
-            data += vbNewLine & "Ay:" & GetReverseInt16(device.Data, 3) / 4.ToString
-            data += vbNewLine & "Az:" & GetReverseInt16(device.Data, 5) / 4.ToString
+            data += vbNewLine & "Ax:" & GetReverseInt16(device.Data, 1) / 4
+            data += vbNewLine & "Ay:" & GetReverseInt16(device.Data, 3) / 4
+            data += vbNewLine & "Az:" & GetReverseInt16(device.Data, 5) / 4
             data += vbNewLine & "Mx:" & GetReverseInt16(device.Data, 7).ToString
             data += vbNewLine & "My:" & GetReverseInt16(device.Data, 9).ToString
             data += vbNewLine & "Mz:" & GetReverseInt16(device.Data, 11).ToString
@@ -547,7 +547,7 @@ Public Class frmScan
         End If
     End Sub
 
-    Private Sub ShowPiercent(ByVal percent As Byte)
+    Private Sub ShowPercent(ByVal percent As Byte)
         lblWait.Text = percent & "%"
     End Sub
 
@@ -668,29 +668,29 @@ Public Class frmScan
     Public Sub ReceiveUDP()
         Dim ep As New Net.IPEndPoint(Net.IPAddress.Any, 0) 'bind to all available IP addresses
         Dim rcvBuffer() As Byte
-        Dim data1 As String
+        Dim answer As String
         Dim index1 As Integer
         Dim index2 As Integer
-        Dim text1 As String
-        Dim text2 As String
+        Dim dongleName As String
+        Dim answerRnd As String
         Try
             Do While True 'Loop thread
                 rcvBuffer = UDP_In.Receive(ep)
-                data1 = System.Text.ASCIIEncoding.Default.GetString(rcvBuffer)
-                If InStr(data1, "mireZa-LAN") > 0 Then
+                answer = System.Text.ASCIIEncoding.Default.GetString(rcvBuffer)
+                If InStr(answer, "mireZa-LAN") > 0 Then
                     Debug.Print(ep.Address.ToString)
-                    index1 = InStr(data1, "MYNAME:")
-                    index2 = InStr(index1 + 1, data1, vbCrLf)
+                    index1 = InStr(answer, "MYNAME:")
+                    index2 = InStr(index1 + 1, answer, vbCrLf)
                     If (index1 > 0) And ((index2 - index1) > 7) Then
-                        text1 = Mid(data1, index1 + 7, index2 - index1 - 7)
-                        index1 = InStr(data1, "RE.mireZa.pl: ")
-                        If data1.Length >= (index1 + 13 + 32) Then
-                            text2 = data1.Substring(index1 + 13, 32)
-                            If text2 = RndStr Then
+                        dongleName = Mid(answer, index1 + 7, index2 - index1 - 7)
+                        index1 = InStr(answer, "RE.mireZa.pl: ")
+                        If answer.Length >= (index1 + 13 + 32) Then
+                            answerRnd = answer.Substring(index1 + 13, 32)
+                            If answerRnd = RndStr Then
                                 Me.Invoke(Sub()
-                                              collPort.Add(text1)
-                                              collIpAddr.Add(ep.Address.ToString, text1)
-                                              If text1 = My.Settings.port Then
+                                              collPort.Add(dongleName)
+                                              collIpAddr.Add(ep.Address.ToString, dongleName)
+                                              If dongleName = My.Settings.port Then
                                                   collPortIndex = collPort.Count
                                                   collPortOld = collPortIndex
                                                   lblPort.Text = collPort(collPortIndex)
