@@ -83,8 +83,7 @@ Public Class frmChart
 		Array.Sort(Files)
 		fileIndex = Files.Length - 1
 		readData(Files(fileIndex))
-		Dim newDate As Date = getDate(Files(fileIndex))
-		ShowDate(newDate)
+		ShowDate(getDate(Files(fileIndex)))
 		' Set before painting, because the chart draws Me.Text and lblDate.Text into the image.
 		Text = DeviceName
 		paintChart()
@@ -137,8 +136,7 @@ Public Class frmChart
 		' unreadable part into 0, and New Date then throws.
 		Dim Dt As String = file.Substring(file.Length - 14, 10)
 		Dim tab() As String = Split(Dt, "_")
-		Dim date1 As New Date(Val(tab(0)), Val(tab(1)), Val(tab(2)))
-		Return date1
+		Return New Date(Val(tab(0)), Val(tab(1)), Val(tab(2)))
 	End Function
 
 	Private Function readData(ByVal file As String) As Boolean
@@ -202,7 +200,7 @@ Public Class frmChart
 		Dim brushScale As New SolidBrush(Color.Black)
 		Dim scaleFormat As New StringFormat
 		Dim rectScale As New RectangleF(2, bmp.Height - Yo + 8, 100, 30)
-		Dim pen2 As Pen = New Pen(Color.OrangeRed, 1)
+		Dim penTemp As Pen = New Pen(Color.OrangeRed, 1)
 
 		g.DrawLine(penGreyBoldAxis, Xo, bmp.Height - Yo, 516, bmp.Height - Yo)
 		g.DrawLine(penGreyAxis, Xo, bmp.Height - Yo - 300, Xo, bmp.Height - Yo + 8)
@@ -282,7 +280,7 @@ Public Class frmChart
 			y = 3 * TempTab(3 * x - 3) + 90
 			Dim y2 As Integer = 3 * TempTab(3 * x) + 90
 			If (y2 > 0) And (y > 0) Then
-				g.DrawLine(pen2, x + Xo - 1, bmp.Height - Yo - y, x + Xo, bmp.Height - Yo - y2)
+				g.DrawLine(penTemp, x + Xo - 1, bmp.Height - Yo - y, x + Xo, bmp.Height - Yo - y2)
 			End If
 		Next
 
@@ -293,17 +291,15 @@ Public Class frmChart
 
 	Private Sub paintChart2(ByRef pic As PictureBox)
 		Dim img As Bitmap
-		Dim myFont As New Font("Arial", 8)
-		Dim myBrush As New SolidBrush(Color.Black)
 		Dim textFormat As New StringFormat
 		Dim rectText As New RectangleF(2, 0, 100, 30)
-		Dim i_min As Single
-		Dim i_max As Single
+		Dim tempMin As Single
+		Dim tempMax As Single
 		Dim avg As Single
 		Dim count As Integer
 
 		Dim installationDir As String = New System.IO.FileInfo(System.Windows.Forms.Application.ExecutablePath).DirectoryName
-		Dim pen2 As Pen = New Pen(Color.FromArgb(&H1B, &HC6, &HB4), 1)
+		Dim penHum As Pen = New Pen(Color.FromArgb(&H1B, &HC6, &HB4), 1)
 		Dim penTemp As Pen = New Pen(Color.FromArgb(&HFA, &H62, &H0), 1)
 
 		' The scale image supplies axes and labels; if the file is missing, img stays Nothing and
@@ -322,14 +318,14 @@ Public Class frmChart
 			Dim y2 As Integer = 4 * TempTab(2 * x) + 120
 			If (y2 > 0) And (y > 0) Then g.DrawLine(penTemp, x + Xo - 1, img.Height - Yo - y, x + Xo, img.Height - Yo - y2)
 		Next
-		i_min = 100
-		i_max = -100
+		tempMin = 100
+		tempMax = -100
 		' Minute x counts only when minute x-1 also holds a reading above -30°C, so isolated
 		' readings are left out, and minutes 0 and 1439 are never counted themselves.
 		For x = 1 To 1438
 			If (TempTab(x - 1) > -30) And (TempTab(x) > -30) Then
-				If (TempTab(x) > i_max) Then i_max = TempTab(x)
-				If (TempTab(x) < i_min) Then i_min = TempTab(x)
+				If (TempTab(x) > tempMax) Then tempMax = TempTab(x)
+				If (TempTab(x) < tempMin) Then tempMin = TempTab(x)
 				avg += TempTab(x)
 				count += 1
 			End If
@@ -342,7 +338,7 @@ Public Class frmChart
 				' text row at 418 px.
 				y = 4 * HumTab(2 * x - 2)
 				Dim y2 As Integer = 4 * HumTab(2 * x)
-				g.DrawLine(pen2, x + Xo - 1, img.Height - Yo - y, x + Xo, img.Height - Yo - y2)
+				g.DrawLine(penHum, x + Xo - 1, img.Height - Yo - y, x + Xo, img.Height - Yo - y2)
 			End If
 		Next
 
@@ -358,12 +354,12 @@ Public Class frmChart
 				rectText.X = 366
 				g.DrawString("avg= " & avg.ToString("#0.0") & "°C", fontScale, brushScale, rectText, textFormat)
 				rectText.X = 266
-				g.DrawString("min= " & i_min.ToString("#0.0") & "°C", fontScale, brushScale, rectText, textFormat)
+				g.DrawString("min= " & tempMin.ToString("#0.0") & "°C", fontScale, brushScale, rectText, textFormat)
 				rectText.X = 466
-				g.DrawString("max= " & i_max.ToString("#0.0") & "°C", fontScale, brushScale, rectText, textFormat)
+				g.DrawString("max= " & tempMax.ToString("#0.0") & "°C", fontScale, brushScale, rectText, textFormat)
 			End If
 		End If
-		rectText.X = 36
+		rectText.X = Xo
 		g.DrawString(Me.Text, fontScale, brushScale, rectText, textFormat)
 		rectText.X = 686
 		g.DrawString(lblDate.Text, fontScale, brushScale, rectText, textFormat)
@@ -375,17 +371,15 @@ Public Class frmChart
 
 	Private Sub paintChart1(ByRef pic As PictureBox)
 		Dim img As Bitmap
-		Dim myFont As New Font("Arial", 8)
-		Dim myBrush As New SolidBrush(Color.Black)
 		Dim textFormat As New StringFormat
 		Dim rectText As New RectangleF(2, 0, 100, 30)
-		Dim m_TempMax As Single
-		Dim m_TempMin As Single
+		Dim tempMax As Single
+		Dim tempMin As Single
 		Dim avg As Single
 		Dim count As Integer
 
 		Dim installationDir As String = New System.IO.FileInfo(System.Windows.Forms.Application.ExecutablePath).DirectoryName
-		Dim pen2 As Pen = New Pen(Color.FromArgb(&H1B, &HC6, &HB4), 1)
+		Dim penHum As Pen = New Pen(Color.FromArgb(&H1B, &HC6, &HB4), 1)
 		Dim penTemp As Pen = New Pen(Color.FromArgb(&HFA, &H62, &H0), 1)
 
 		' Same missing-file rule as for scale_m.png.
@@ -403,13 +397,13 @@ Public Class frmChart
 			Dim y2 As Integer = 4 * TempTab(x) + 120
 			If (y2 > 0) And (y > 0) Then g.DrawLine(penTemp, x + Xo - 1, img.Height - Yo - y, x + Xo, img.Height - Yo - y2)
 		Next
-		m_TempMin = 100
-		m_TempMax = -100
+		tempMin = 100
+		tempMax = -100
 		' Same counting rules as in paintChart2.
 		For x = 1 To 1438
 			If (TempTab(x - 1) > -30) And (TempTab(x) > -30) Then
-				If (TempTab(x) > m_TempMax) Then m_TempMax = TempTab(x)
-				If (TempTab(x) < m_TempMin) Then m_TempMin = TempTab(x)
+				If (TempTab(x) > tempMax) Then tempMax = TempTab(x)
+				If (TempTab(x) < tempMin) Then tempMin = TempTab(x)
 				avg += TempTab(x)
 				count += 1
 			End If
@@ -419,7 +413,7 @@ Public Class frmChart
 			If (HumTab(x - 1) > 0) And (HumTab(x) > 0) Then
 				y = 4 * HumTab(x - 1)
 				Dim y2 As Integer = 4 * HumTab(x)
-				g.DrawLine(pen2, x + Xo - 1, img.Height - Yo - y, x + Xo, img.Height - Yo - y2)
+				g.DrawLine(penHum, x + Xo - 1, img.Height - Yo - y, x + Xo, img.Height - Yo - y2)
 			End If
 		Next
 
@@ -435,12 +429,12 @@ Public Class frmChart
 				rectText.X = 726
 				g.DrawString("avg= " & avg.ToString("#0.0") & "°C", fontScale, brushScale, rectText, textFormat)
 				rectText.X = 626
-				g.DrawString("min= " & m_TempMin.ToString("#0.0") & "°C", fontScale, brushScale, rectText, textFormat)
+				g.DrawString("min= " & tempMin.ToString("#0.0") & "°C", fontScale, brushScale, rectText, textFormat)
 				rectText.X = 816
-				g.DrawString("max= " & m_TempMax.ToString("#0.0") & "°C", fontScale, brushScale, rectText, textFormat)
+				g.DrawString("max= " & tempMax.ToString("#0.0") & "°C", fontScale, brushScale, rectText, textFormat)
 			End If
 		End If
-		rectText.X = 36
+		rectText.X = Xo
 		g.DrawString(Me.Text, fontScale, brushScale, rectText, textFormat)
 		rectText.X = 1406
 		g.DrawString(lblDate.Text, fontScale, brushScale, rectText, textFormat)
@@ -452,11 +446,11 @@ Public Class frmChart
 
 	Private Sub ShowPressure(ByVal g As Graphics, ByVal Height As Integer, ByVal x As Integer, ByVal y As Integer)
 		Dim cnt As Integer
-		Dim pMedian As Single
+		Dim pAvg As Single
 		Dim rectText As New RectangleF(Xo + x + 6 - 40, Height - Yo - y + 20, 80, 18)
 		Dim m As Integer
 		Dim n As Integer
-		Dim pMedian2 As Single
+		Dim pAvg2 As Single
 		Dim bgBrush As New SolidBrush(Color.FromArgb(&H80, &HD6, &HDA, &HCB))
 		Dim foreBrush As New SolidBrush(Color.FromArgb(&HFF, &H41, &H69, &HE1))
 		Dim textFont As New Font("Tahoma", 10)
@@ -467,16 +461,16 @@ Public Class frmChart
 			' Only 720 to 1270 hPa, exclusive, counts as a reading, which also excludes the zero
 			' fill of empty minutes.
 			If ((PressTab(i) > 720) And (PressTab(i) < 1270)) Then
-				pMedian += PressTab(i)
+				pAvg += PressTab(i)
 				cnt += 1
 			End If
 		Next
 		' With no valid pressure nothing is drawn, not even the box.
 		If cnt = 0 Then Exit Sub
-		pMedian /= cnt
+		pAvg /= cnt
 		g.FillRectangle(bgBrush, Xo + x - rectText.Width / 2, Height - Yo - y, 100, 40)
 		g.DrawImage(My.Resources.pressure_16, Xo + x, Height - Yo - y + 4)
-		g.DrawString(pMedian.ToString("#.#") & " hPa", textFont, foreBrush, rectText, scaleFormat)
+		g.DrawString(pAvg.ToString("#.#") & " hPa", textFont, foreBrush, rectText, scaleFormat)
 		For i = 1440 - 1 To 0 Step -1
 			If ((PressTab(i) > 720) And (PressTab(i) < 1270)) Then Exit For
 		Next
@@ -492,33 +486,33 @@ Public Class frmChart
 		m = (m + n) / 2
 		n = m + 1
 
-		pMedian = 0
+		pAvg = 0
 		cnt = 0
 		For i = 0 To m
 			If (PressTab(i) > 720) And (PressTab(i) < 1270) Then
-				pMedian += PressTab(i)
+				pAvg += PressTab(i)
 				cnt += 1
 			End If
 		Next
 		' cnt cannot be zero here: the first valid minute lies at or before the midpoint, and the
 		' last one lies after it.
-		pMedian /= cnt
+		pAvg /= cnt
 
-		pMedian2 = 0
+		pAvg2 = 0
 		cnt = 0
 		For i = n To 1440 - 1
 			If ((PressTab(i) > 720) And (PressTab(i) < 1270)) Then
-				pMedian2 += PressTab(i)
+				pAvg2 += PressTab(i)
 				cnt += 1
 			End If
 		Next
-		pMedian2 /= cnt
+		pAvg2 /= cnt
 		' If the second half averages more than 2 hPa above the first, the up arrow is drawn; more
 		' than 2 below draws the down arrow; otherwise the level arrow.
-		If pMedian2 - pMedian > 2 Then
+		If pAvg2 - pAvg > 2 Then
 			g.DrawImage(My.Resources.arrow_up, Xo + x + 40, Height - Yo - y + 20)
 		Else
-			If pMedian2 - pMedian < -2 Then
+			If pAvg2 - pAvg < -2 Then
 				g.DrawImage(My.Resources.arrow_down, Xo + x + 40, Height - Yo - y + 20)
 			Else
 				g.DrawImage(My.Resources.arrow_right, Xo + x + 40, Height - Yo - y + 20)
@@ -547,8 +541,7 @@ Public Class frmChart
 		If fileIndex = 0 Then Exit Sub
 		fileIndex -= 1
 		readData(Files(fileIndex))
-		Dim newDate As Date = getDate(Files(fileIndex))
-		ShowDate(newDate)
+		ShowDate(getDate(Files(fileIndex)))
 		paintChart()
 	End Sub
 
@@ -557,8 +550,7 @@ Public Class frmChart
 		If fileIndex = Files.Length - 1 Then Exit Sub
 		fileIndex += 1
 		readData(Files(fileIndex))
-		Dim newDate As Date = getDate(Files(fileIndex))
-		ShowDate(newDate)
+		ShowDate(getDate(Files(fileIndex)))
 		paintChart()
 	End Sub
 
@@ -575,30 +567,30 @@ Public Class frmChart
 		If e.X <= Xo Then Exit Sub
 		If e.X >= Xo + ChartWidth Then Exit Sub
 		If e.Y >= picChart1.Height - Yo Then Exit Sub
-		Dim sameHum As Integer
-		Dim sameTemp As Integer
-		' sameTemp and sameHum are the curves' heights above the axis at that minute, left at 0
+		Dim humY As Integer
+		Dim tempY As Integer
+		' tempY and humY are the curves' heights above the axis at that minute, left at 0
 		' where there is no reading.
 		Select Case mode
 			Case 1
 				infoTime = e.X - Xo
-				If TempTab(infoTime) > -30 Then sameTemp = 4 * TempTab(infoTime) + 120
-				If HumTab(infoTime) > 0 Then sameHum = 4 * HumTab(infoTime)
-				Debug.Print(e.Y & "  " & sameTemp & "   " & sameHum)
+				If TempTab(infoTime) > -30 Then tempY = 4 * TempTab(infoTime) + 120
+				If HumTab(infoTime) > 0 Then humY = 4 * HumTab(infoTime)
+				Debug.Print(e.Y & "  " & tempY & "   " & humY)
 			Case 2
 				' In mode 2 a pixel covers two minutes, e.g. a click at x = 136 gives (136-36)*2 =
 				' minute 200.
 				infoTime = (e.X - Xo) * 2
-				If TempTab(infoTime) > -30 Then sameTemp = 4 * TempTab(infoTime) + 120
-				If HumTab(infoTime) > 0 Then sameHum = 4 * HumTab(infoTime)
-				Debug.Print(e.Y & "  " & sameTemp & "   " & sameHum)
+				If TempTab(infoTime) > -30 Then tempY = 4 * TempTab(infoTime) + 120
+				If HumTab(infoTime) > 0 Then humY = 4 * HumTab(infoTime)
+				Debug.Print(e.Y & "  " & tempY & "   " & humY)
 			Case 3
 		End Select
-		sameHum = picChart1.Height - Yo - sameHum
-		sameTemp = picChart1.Height - Yo - sameTemp
+		humY = picChart1.Height - Yo - humY
+		tempY = picChart1.Height - Yo - tempY
 		' The panel follows whichever curve is nearer the click; without humidity it follows
 		' temperature.
-		If Math.Abs(e.Y - sameHum) < Math.Abs(e.Y - sameTemp) Then infoMode = True Else infoMode = False
+		If Math.Abs(e.Y - humY) < Math.Abs(e.Y - tempY) Then infoMode = True Else infoMode = False
 		If HumTab(infoTime) = 0 Then infoMode = False
 		pnlInfo.Visible = True
 		ShowInfo()
@@ -618,17 +610,17 @@ Public Class frmChart
 
 	Private Sub ShowInfo()
 		If NoData Then Exit Sub
-		Dim k As Integer, p As Integer
+		Dim humHeight As Integer, curveHeight As Integer
 		Select Case mode
 			Case 1
 				' Centres the panel on the minute's pixel column; mode 2 halves the minute.
 				pnlInfo.Left = (Xo + infoTime) - (pnlInfo.Width / 2)
-				If TempTab(infoTime) > -30 Then p = 4 * TempTab(infoTime) + 120
-				If HumTab(infoTime) > 0 Then k = 4 * HumTab(infoTime)
+				If TempTab(infoTime) > -30 Then curveHeight = 4 * TempTab(infoTime) + 120
+				If HumTab(infoTime) > 0 Then humHeight = 4 * HumTab(infoTime)
 			Case 2
 				pnlInfo.Left = (Xo + infoTime / 2) - (pnlInfo.Width / 2)
-				If TempTab(infoTime) > -30 Then p = 4 * TempTab(infoTime) + 120
-				If HumTab(infoTime) > 0 Then k = 4 * HumTab(infoTime)
+				If TempTab(infoTime) > -30 Then curveHeight = 4 * TempTab(infoTime) + 120
+				If HumTab(infoTime) > 0 Then humHeight = 4 * HumTab(infoTime)
 			Case 3
 		End Select
 		If TempTab(infoTime) > -30 Then lblInfoTemp.Text = TempTab(infoTime).ToString("#0.00") & "°C" Else lblInfoTemp.Text = "- -"
@@ -636,11 +628,11 @@ Public Class frmChart
 		' New Date is midnight, so adding infoTime minutes formats as clock time, e.g. 200 gives
 		' 03:20.
 		lblInfoTime.Text = (New Date).AddMinutes(infoTime).ToString("HH:mm")
-		If infoMode Then p = k
+		If infoMode Then curveHeight = humHeight
 		' With no value for the followed curve, the panel sits at mid-height.
-		If p = 0 Then p = picChart1.Height / 2
-		' Puts the panel's bottom edge p pixels above the axis, on the curve point.
-		pnlInfo.Top = picChart1.Height - Yo - pnlInfo.Height - p
+		If curveHeight = 0 Then curveHeight = picChart1.Height / 2
+		' Puts the panel's bottom edge curveHeight pixels above the axis, on the curve point.
+		pnlInfo.Top = picChart1.Height - Yo - pnlInfo.Height - curveHeight
 	End Sub
 
 	Protected Overrides Function ProcessCmdKey(ByRef msg As System.Windows.Forms.Message, ByVal keyData As System.Windows.Forms.Keys) As Boolean
